@@ -585,7 +585,7 @@ Public Module GameWindow
                 If Not IsNothing(Window) Then
                     If Globals.Images.ContainsKey(value) Then
                         Dim betterstreamthanbase64becausethereshourglassthing As New IO.MemoryStream
-                        Globals.Images.Item(value).Save(betterstreamthanbase64becausethereshourglassthing, Imaging.ImageFormat.Png)
+                        Globals.Images.Item(value).Save(betterstreamthanbase64becausethereshourglassthing, Drawing.Imaging.ImageFormat.Png)
                         Dim sfmlimagehappinessmoment As New SFML.Graphics.Image(betterstreamthanbase64becausethereshourglassthing)
                         Window.SetIcon(sfmlimagehappinessmoment.Size.X, sfmlimagehappinessmoment.Size.Y, sfmlimagehappinessmoment.Pixels)
                     Else
@@ -660,7 +660,7 @@ Public Module GameWindow
         Get
             Try
                 If Not IsNothing(Window) Then
-                    Return Math.Round(__framerate, 1)
+                    Return System.Math.Round(__framerate, 1)
                 Else
                     Throw New UserCausedException(UserExceptionCause.InitializationInvalid, "The window hasn't been initalized yet!", "Initalize the window using the GameWindow.Create function!")
                 End If

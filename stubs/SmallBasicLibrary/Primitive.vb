@@ -31,7 +31,7 @@ Namespace Microsoft.SmallBasic.Library
         ''' <summary>An index not in the array gives an empty value.</summary>
         Default Public ReadOnly Property Item(index As Primitive) As Primitive
             Get
-                Dim value As Primitive
+                Dim value As Primitive = Nothing
                 If _map IsNot Nothing AndAlso _map.TryGetValue(index, value) Then Return value
                 Return New Primitive("")
             End Get

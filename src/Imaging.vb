@@ -403,6 +403,8 @@ Public Module Imaging
                 ' X and Y give the top-left corner of the text's layout box, not its baseline.
                 g.DrawString(CStr(Text), f, New Drawing.SolidBrush(c), CInt(X), CInt(Y))
                 g.Dispose()
+                ' The font's family lives in pfc, which must not be collected before the drawing ends.
+                GC.KeepAlive(pfc)
                 Return Logic.True
             Else
                 Throw New UserCausedException(UserExceptionCause.ImageNotFound, "The Image '" & CStr(Name) & "' doesn't exist!", "Has the Image been loaded / created and is it's name spelled right?")

@@ -873,6 +873,7 @@ Public Module GameWindow
             End If
             __height = CInt(Y)
             __width = CInt(X)
+            __title = T
             ' The operating system chooses the first position, so it is read back from the
             ' window rather than assumed. ScreenWidth, ScreenHeight and the Position getters
             ' depend on it.

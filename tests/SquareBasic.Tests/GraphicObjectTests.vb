@@ -3,9 +3,7 @@ Public Class GraphicObjectTests
     Private Const FontFile As String = "/usr/share/fonts/truetype/dejavu/DejaVuSans.ttf"
 
     Public Sub New()
-        For Each name As String In {"sprite", "text", "rect", "circle", "a", "b", "c"}
-            If CBool(GraphicObjects.Exists(name)) Then GraphicObjects.RemoveObject(name)
-        Next
+        Globals.Drawables.Clear()
     End Sub
 
     <Fact>

@@ -20,9 +20,7 @@ Public Class GraphicObjectTests
         SquareBasic.ImageList.CreateNew("other", 8, 8)
         Assert.True(CBool(GraphicObjects.SetImage("sprite", "other")))
         Assert.True(CBool(GraphicObjects.SetImage("rect", "other")))
-        Dim drain As Primitive = Errors.LastErrorReason
-        Assert.False(CBool(GraphicObjects.SetImage("text", "other")))
-        Assert.Equal("ObjectTypeInvalid", CStr(Errors.LastErrorReason))
+        AssertFails("ObjectTypeInvalid", Function() GraphicObjects.SetImage("text", "other"))
 
         Assert.True(CBool(GraphicObjects.RemoveObject("circle")))
         Assert.False(CBool(GraphicObjects.Exists("circle")))
@@ -93,17 +91,11 @@ Public Class GraphicObjectTests
     <Fact>
     Public Sub WrongNamesAndKindsAreReported()
         GraphicObjects.AddRectangle("rect", 4, 4)
-        Dim cases As New List(Of Tuple(Of Func(Of Primitive), String)) From {
-            Tuple.Create(Of Func(Of Primitive), String)(Function() GraphicObjects.AddCircle("rect", 3), "ObjectExistsAlready"),
-            Tuple.Create(Of Func(Of Primitive), String)(Function() GraphicObjects.SetRadius("rect", 3), "ObjectTypeInvalid"),
-            Tuple.Create(Of Func(Of Primitive), String)(Function() GraphicObjects.GetPositionX("nobody"), "ObjectNotFound"),
-            Tuple.Create(Of Func(Of Primitive), String)(Function() GraphicObjects.GetCollision("rect", "nobody"), "ObjectNotFound"),
-            Tuple.Create(Of Func(Of Primitive), String)(Function() GraphicObjects.AddSprite("sprite", "no image"), "ImageNotFound"),
-            Tuple.Create(Of Func(Of Primitive), String)(Function() GraphicObjects.AddText("text", "No Such Font"), "ResourceNotFound")}
-        For Each item In cases
-            Dim drain As Primitive = Errors.LastErrorReason
-            Assert.False(CBool(item.Item1.Invoke()))
-            Assert.Equal(item.Item2, CStr(Errors.LastErrorReason))
-        Next
+        AssertFails("ObjectExistsAlready", Function() GraphicObjects.AddCircle("rect", 3))
+        AssertFails("ObjectTypeInvalid", Function() GraphicObjects.SetRadius("rect", 3))
+        AssertFails("ObjectNotFound", Function() GraphicObjects.GetPositionX("nobody"))
+        AssertFails("ObjectNotFound", Function() GraphicObjects.GetCollision("rect", "nobody"))
+        AssertFails("ImageNotFound", Function() GraphicObjects.AddSprite("sprite", "no image"))
+        AssertFails("ResourceNotFound", Function() GraphicObjects.AddText("text", "No Such Font"))
     End Sub
 End Class

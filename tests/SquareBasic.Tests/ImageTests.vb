@@ -38,9 +38,7 @@ Public Class ImageTests
         Assert.Equal(New Size(6, 5), Saved("new").Size)
 
         Assert.True(CBool(SquareBasic.ImageList.RemoveImage("copy")))
-        Dim drain As Primitive = Errors.LastErrorReason
-        Assert.False(CBool(Imaging.GetWidth("copy")))
-        Assert.Equal("ImageNotFound", CStr(Errors.LastErrorReason))
+        AssertFails("ImageNotFound", Function() Imaging.GetWidth("copy"))
     End Sub
 
     <Fact>
@@ -151,19 +149,13 @@ Public Class ImageTests
     <Fact>
     Public Sub BadArgumentsAreReportedThroughErrors()
         SquareBasic.ImageList.CreateNew("small", 10, 10)
-        Dim cases As New List(Of Tuple(Of Func(Of Primitive), String)) From {
-            Tuple.Create(Of Func(Of Primitive), String)(Function() Imaging.FlipVertically("nothing"), "ImageNotFound"),
-            Tuple.Create(Of Func(Of Primitive), String)(Function() Imaging.DrawLine("small", 0, 0, 5, 5, "Red", 256), "ParameterInvalid"),
-            Tuple.Create(Of Func(Of Primitive), String)(Function() Imaging.DrawSolidRectangle("small", 0, 0, 0, 5, "Red", 255), "ParameterInvalid"),
-            Tuple.Create(Of Func(Of Primitive), String)(Function() Imaging.GetPixel("small", 10, 0), "ParameterInvalid"),
-            Tuple.Create(Of Func(Of Primitive), String)(Function() Imaging.DrawText("small", "a", 0, 0, "No Such Font", 10, "Red", 255), "FontNotFound"),
-            Tuple.Create(Of Func(Of Primitive), String)(Function() Fonts.GetSystemFontPath("No Such Font"), "FontNotFound"),
-            Tuple.Create(Of Func(Of Primitive), String)(Function() SquareBasic.ImageList.LoadFromFile("x", IO.Path.Combine(Folder, "none.png")), "ResourceNotFound"),
-            Tuple.Create(Of Func(Of Primitive), String)(Function() SquareBasic.ImageList.DuplicateImage("small", "small"), "ParameterInvalid")}
-        For Each item In cases
-            Dim drain As Primitive = Errors.LastErrorReason
-            Assert.False(CBool(item.Item1.Invoke()))
-            Assert.Equal(item.Item2, CStr(Errors.LastErrorReason))
-        Next
+        AssertFails("ImageNotFound", Function() Imaging.FlipVertically("nothing"))
+        AssertFails("ParameterInvalid", Function() Imaging.DrawLine("small", 0, 0, 5, 5, "Red", 256))
+        AssertFails("ParameterInvalid", Function() Imaging.DrawSolidRectangle("small", 0, 0, 0, 5, "Red", 255))
+        AssertFails("ParameterInvalid", Function() Imaging.GetPixel("small", 10, 0))
+        AssertFails("FontNotFound", Function() Imaging.DrawText("small", "a", 0, 0, "No Such Font", 10, "Red", 255))
+        AssertFails("FontNotFound", Function() Fonts.GetSystemFontPath("No Such Font"))
+        AssertFails("ResourceNotFound", Function() SquareBasic.ImageList.LoadFromFile("x", IO.Path.Combine(Folder, "none.png")))
+        AssertFails("ParameterInvalid", Function() SquareBasic.ImageList.DuplicateImage("small", "small"))
     End Sub
 End Class

@@ -44,12 +44,8 @@ Public Class SoundTests
 
     <Fact>
     Public Sub MissingFilesAreResourceNotFound()
-        For Each member As Func(Of Primitive) In {Function() Sound.LoadMusic(IO.Path.Combine(Folder, "none.wav")),
-                                                  Function() Sound.PlaySoundEffect(IO.Path.Combine(Folder, "none.wav"))}
-            Dim drain As Primitive = Errors.LastErrorReason
-            Assert.False(CBool(member.Invoke()))
-            Assert.Equal("ResourceNotFound", CStr(Errors.LastErrorReason))
-        Next
+        AssertFails("ResourceNotFound", Function() Sound.LoadMusic(IO.Path.Combine(Folder, "none.wav")))
+        AssertFails("ResourceNotFound", Function() Sound.PlaySoundEffect(IO.Path.Combine(Folder, "none.wav")))
     End Sub
 
     <Fact>

@@ -11,9 +11,7 @@ Public Class StoreAndErrorTests
 
     <Fact>
     Public Sub ReadingAMissingDatabaseIsResourceNotFound()
-        Dim drain As Primitive = Errors.LastErrorReason
-        Assert.False(CBool(Database.Read(IO.Path.Combine(IO.Path.GetTempPath(), "no-such-database.txt"))))
-        Assert.Equal("ResourceNotFound", CStr(Errors.LastErrorReason))
+        AssertFails("ResourceNotFound", Function() Database.Read(IO.Path.Combine(IO.Path.GetTempPath(), "no-such-database.txt")))
     End Sub
 
     <Fact>

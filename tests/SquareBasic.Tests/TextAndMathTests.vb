@@ -42,8 +42,7 @@ Public Class TextAndMathTests
         Dim drain As Primitive = Errors.LastErrorReason
         Assert.False(CBool(AdvancedText.RegexCheckValidity("(")))
         Assert.False(CBool(Errors.LastErrorReason))
-        Assert.False(CBool(AdvancedText.RegexMatches("abc", "(")))
-        Assert.Equal("ParameterInvalid", CStr(Errors.LastErrorReason))
+        AssertFails("ParameterInvalid", Function() AdvancedText.RegexMatches("abc", "("))
         Assert.Equal("AdvancedText.RegexMatches", CStr(Errors.LastErrorObject))
         ' No match is False as well, but records nothing.
         Assert.False(CBool(AdvancedText.RegexGroups("abc", "\d")))

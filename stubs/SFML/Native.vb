@@ -36,7 +36,6 @@ Namespace SFML
         End Function
 
         <UnmanagedFunctionPointer(CallingConvention.Cdecl)> Public Delegate Function Create() As IntPtr
-        <UnmanagedFunctionPointer(CallingConvention.Cdecl)> Public Delegate Sub Destroy(obj As IntPtr)
         <UnmanagedFunctionPointer(CallingConvention.Cdecl)> Public Delegate Sub SetVector(obj As IntPtr, value As Window.Vector2f)
         <UnmanagedFunctionPointer(CallingConvention.Cdecl)> Public Delegate Function GetVector(obj As IntPtr) As Window.Vector2f
         <UnmanagedFunctionPointer(CallingConvention.Cdecl)> Public Delegate Sub SetFloat(obj As IntPtr, value As Single)

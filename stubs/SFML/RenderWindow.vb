@@ -44,9 +44,6 @@ Namespace SFML.Graphics
         Private Shared Sub sfRenderWindow_setPosition(window As IntPtr, position As Vector2i)
         End Sub
         <DllImport(Csfml.Graphics)>
-        Private Shared Function sfRenderWindow_getSize(window As IntPtr) As Vector2u
-        End Function
-        <DllImport(Csfml.Graphics)>
         Private Shared Sub sfRenderWindow_setSize(window As IntPtr, size As Vector2u)
         End Sub
         <DllImport(Csfml.Graphics)>
@@ -106,10 +103,7 @@ Namespace SFML.Graphics
             End Set
         End Property
 
-        Public Property Size As Vector2u
-            Get
-                Return sfRenderWindow_getSize(Handle)
-            End Get
+        Public WriteOnly Property Size As Vector2u
             Set(value As Vector2u)
                 sfRenderWindow_setSize(Handle, value)
             End Set
@@ -183,13 +177,13 @@ Namespace SFML.Graphics
                     Case 6
                         RaiseEvent KeyReleased(Me, New KeyEventArgs With {.Code = CType(Field(4), Keyboard.Key)})
                     Case 7
-                        RaiseEvent MouseWheelMoved(Me, New MouseWheelEventArgs With {.Delta = Field(4), .X = Field(8), .Y = Field(12)})
+                        RaiseEvent MouseWheelMoved(Me, New MouseWheelEventArgs())
                     Case 9
-                        RaiseEvent MouseButtonPressed(Me, New MouseButtonEventArgs With {.Button = CType(Field(4), Mouse.Button), .X = Field(8), .Y = Field(12)})
+                        RaiseEvent MouseButtonPressed(Me, New MouseButtonEventArgs With {.Button = CType(Field(4), Mouse.Button)})
                     Case 10
-                        RaiseEvent MouseButtonReleased(Me, New MouseButtonEventArgs With {.Button = CType(Field(4), Mouse.Button), .X = Field(8), .Y = Field(12)})
+                        RaiseEvent MouseButtonReleased(Me, New MouseButtonEventArgs With {.Button = CType(Field(4), Mouse.Button)})
                     Case 11
-                        RaiseEvent MouseMoved(Me, New MouseMoveEventArgs With {.X = Field(4), .Y = Field(8)})
+                        RaiseEvent MouseMoved(Me, New MouseMoveEventArgs())
                     Case 12
                         RaiseEvent MouseEntered(Me, EventArgs.Empty)
                     Case 13

@@ -40,14 +40,10 @@ Namespace SFML.Window
         End Sub
     End Structure
 
-    <Flags>
+    ''' <summary>CSFML's style bits; Close gives a title bar with a close button.</summary>
     Public Enum Styles As UInteger
-        None = 0
-        Titlebar = 1
-        Resize = 2
         Close = 4
         Fullscreen = 8
-        [Default] = Titlebar Or Resize Or Close
     End Enum
 
     Public NotInheritable Class Keyboard
@@ -165,7 +161,6 @@ Namespace SFML.Window
             Middle
             XButton1
             XButton2
-            ButtonCount
         End Enum
     End Class
 
@@ -195,21 +190,14 @@ Namespace SFML.Window
     Public Class MouseButtonEventArgs
         Inherits EventArgs
         Public Button As Mouse.Button
-        Public X As Integer
-        Public Y As Integer
     End Class
 
     Public Class MouseMoveEventArgs
         Inherits EventArgs
-        Public X As Integer
-        Public Y As Integer
     End Class
 
     Public Class MouseWheelEventArgs
         Inherits EventArgs
-        Public Delta As Integer
-        Public X As Integer
-        Public Y As Integer
     End Class
 
     Public Class JoystickConnectEventArgs

@@ -112,10 +112,6 @@ Namespace Microsoft.SmallBasic.Library
             Return FromNumber(value)
         End Operator
 
-        Public Shared Widening Operator CType(value As Long) As Primitive
-            Return FromNumber(value)
-        End Operator
-
         Public Shared Widening Operator CType(value As Single) As Primitive
             Return New Primitive(value.ToString("R", CultureInfo.InvariantCulture))
         End Operator

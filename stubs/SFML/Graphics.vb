@@ -125,36 +125,8 @@ Namespace SFML.Graphics
         End Function
     End Class
 
-    Public Class Sprite
-        Inherits Transformable
-        Private _texture As Texture
-
-        Public Sub New(texture As Texture)
-            MyBase.New("Sprite")
-            Me.Texture = texture
-        End Sub
-
-        Public Property Texture As Texture
-            Get
-                Return _texture
-            End Get
-            Set(value As Texture)
-                _texture = value
-                Member(Of Native.SetTexture)("setTexture")(Handle, value.Handle, 1)
-            End Set
-        End Property
-
-        Public Property Color As Color
-            Get
-                Return Member(Of Native.GetColor)("getColor")(Handle)
-            End Get
-            Set(value As Color)
-                Member(Of Native.SetColor)("setColor")(Handle, value)
-            End Set
-        End Property
-    End Class
-
-    Public MustInherit Class Shape
+    ''' <summary>A drawable with a texture: sprites and shapes, whose CSFML setTexture is alike.</summary>
+    Public MustInherit Class Textured
         Inherits Transformable
         Private _texture As Texture
 
@@ -171,6 +143,32 @@ Namespace SFML.Graphics
                 Member(Of Native.SetTexture)("setTexture")(Handle, value.Handle, 1)
             End Set
         End Property
+    End Class
+
+    Public Class Sprite
+        Inherits Textured
+
+        Public Sub New(texture As Texture)
+            MyBase.New("Sprite")
+            Me.Texture = texture
+        End Sub
+
+        Public Property Color As Color
+            Get
+                Return Member(Of Native.GetColor)("getColor")(Handle)
+            End Get
+            Set(value As Color)
+                Member(Of Native.SetColor)("setColor")(Handle, value)
+            End Set
+        End Property
+    End Class
+
+    Public MustInherit Class Shape
+        Inherits Textured
+
+        Protected Sub New(kind As String)
+            MyBase.New(kind)
+        End Sub
 
         Public Property FillColor As Color
             Get

@@ -86,7 +86,7 @@ Public Module GameWindow
         Get
             Try
                 If Not IsNothing(Window) Then
-                    Return __singlekey
+                    Return __repeatkey
                 Else
                     Throw New UserCausedException(UserExceptionCause.InitializationInvalid, "The window hasn't been initalized yet!", "Initalize the window using the GameWindow.Create function!")
                 End If
@@ -97,8 +97,8 @@ Public Module GameWindow
         Set(value As Primitive)
             Try
                 If Not IsNothing(Window) Then
-                    __singlekey = value
-                    Window.SetKeyRepeatEnabled(__singlekey)
+                    __repeatkey = value
+                    Window.SetKeyRepeatEnabled(__repeatkey)
                 Else
                     Throw New UserCausedException(UserExceptionCause.InitializationInvalid, "The window hasn't been initalized yet!", "Initalize the window using the GameWindow.Create function!")
                 End If

@@ -140,6 +140,14 @@ Public Class WindowTests
         AddHandler GameWindow.MouseLeft, handlers("MouseLeft")
         AddHandler GameWindow.Closed, handlers("Closed")
         Try
+            Assert.True(CBool(GameWindow.UseKeyRepeat))
+            GameWindow.UseKeyRepeat = False
+            Assert.False(CBool(GameWindow.UseKeyRepeat))
+            Run("xdotool", "windowfocus --sync " & id & " keydown b sleep 1.2 keyup b")
+            Pump()
+            Assert.Equal(1, raised.FindAll(Function(name) name = "KeyPressed").Count)
+            GameWindow.UseKeyRepeat = True
+
             Run("xdotool", "mousemove 10 10")
             Pump()
             Run("xdotool", "mousemove 150 160 windowfocus --sync " & id & " key a click 3 click 4")

@@ -36,7 +36,9 @@ Public Module AdvancedText
         Try
             Dim ReturnString As String = ""
             Dim LoopDelimiter As String = CType(Delimiter, String)
-            For i As Integer = 0 To CType(List.GetItemCount(), Integer)
+            ' The list's keys run from 0, as Split gives them, or from 1, as in a Small Basic array.
+            Dim First As Integer = If(CBool(Microsoft.SmallBasic.Library.Array.ContainsIndex(List, 0)), 0, 1)
+            For i As Integer = First To First + CType(List.GetItemCount(), Integer) - 1
                 ' A delimiter is added only once the result is non-empty, so leading empty items
                 ' add no delimiter.
                 If Not ReturnString = "" Then

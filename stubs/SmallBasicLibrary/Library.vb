@@ -1,5 +1,5 @@
 ' Stand-in for the rest of the Small Basic runtime that this project calls: the type attribute,
-' the event callback, Math, Program and the ImageList of loaded images.
+' the event callback, Math, Array, Program and the ImageList of loaded images.
 Imports System.Collections.Generic
 Imports System.Drawing
 
@@ -26,6 +26,12 @@ Namespace Microsoft.SmallBasic.Library
         ''' <summary>A whole number from 1 to maxNumber.</summary>
         Public Shared Function GetRandomNumber(maxNumber As Primitive) As Primitive
             Return Random.Next(1, System.Math.Max(1, CInt(maxNumber)) + 1)
+        End Function
+    End Class
+
+    Public NotInheritable Class Array
+        Public Shared Function ContainsIndex(array As Primitive, index As Primitive) As Primitive
+            Return array.ContainsKey(index)
         End Function
     End Class
 

@@ -28,6 +28,10 @@ Namespace Microsoft.SmallBasic.Library
             Return If(_map Is Nothing, 0, _map.Count)
         End Function
 
+        Friend Function ContainsKey(index As Primitive) As Boolean
+            Return _map IsNot Nothing AndAlso _map.ContainsKey(index)
+        End Function
+
         ''' <summary>An index not in the array gives an empty value.</summary>
         Default Public ReadOnly Property Item(index As Primitive) As Primitive
             Get

@@ -20,6 +20,7 @@ Public Class TextAndMathTests
         Assert.Equal("a", CStr(items(0)))
         Assert.Equal("", CStr(items(1)))
         Assert.Equal("b", CStr(items(2)))
+        Assert.Equal("a,,b", CStr(AdvancedText.Join(items, ",")))
         ' Join counts from the Small Basic array's first index, 1; the empty item 0 adds no delimiter.
         Dim list As New Dictionary(Of Primitive, Primitive) From {{1, "x"}, {2, "y"}, {3, "z"}}
         Assert.Equal("x;y;z", CStr(AdvancedText.Join(New Primitive(list), ";")))

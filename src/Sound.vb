@@ -51,6 +51,8 @@ Imports SFML.Audio
                     ' another track. A first load uses SFML's default volume.
                     Dim Volume As Single = Music.Volume
                     Music.Dispose()
+                    ' Cleared first, so a file that fails to open leaves no disposed track behind.
+                    Music = Nothing
                     Music = New Music(Path)
                     Music.Volume = Volume
                 Else
@@ -82,6 +84,7 @@ Imports SFML.Audio
                     If SoundEffect.Status <> SoundStatus.Stopped Then SoundEffect.Stop()
                     Dim Volume As Single = SoundEffect.Volume
                     SoundEffect.Dispose()
+                    SoundEffect = Nothing
                     SoundEffect = New Music(Path)
                     SoundEffect.Volume = Volume
                 Else

@@ -75,6 +75,18 @@ Public Class SoundTests
     End Sub
 
     <Fact>
+    Public Sub AFileThatFailsToOpenLeavesNothingLoaded()
+        Dim noise As String = IO.Path.Combine(Folder, "noise.wav")
+        IO.File.WriteAllText(noise, "no sound in here")
+        Sound.LoadMusic(Tone("kept", 1, 440))
+        Assert.False(CBool(Sound.LoadMusic(noise)))
+        AssertFails("InitializationInvalid", Function() Sound.PlayMusic())
+        Sound.PlaySoundEffect(Tone("cut", 1, 440))
+        Assert.False(CBool(Sound.PlaySoundEffect(noise)))
+        AssertFails("InitializationInvalid", Function() Sound.SoundEffectVolume)
+    End Sub
+
+    <Fact>
     Public Sub SoundEffectsPlayAtOnceAndReplaceEachOther()
         Assert.True(CBool(Sound.PlaySoundEffect(Tone("effect", 1, 660))))
         Assert.True(CBool(Sound.IsSoundEffectLoaded))

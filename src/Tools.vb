@@ -42,7 +42,7 @@ Public Class Tools
 
     ''' <summary>
     ''' Digits and ASCII letters pass through, a space becomes "%20" or "+", and every other
-    ''' character becomes "%" plus its hex code: "a b!" gives "a%20b%21".
+    ''' character becomes "%" plus its hex code, two digits at least: "a b!" gives "a%20b%21".
     ''' </summary>
     Public Shared Function URLEncode(ByVal StringToEncode As String, Optional ByVal UsePlusRatherThanHexForSpace As Boolean = False) As String
         Dim TempAns As String = ""
@@ -60,7 +60,7 @@ Public Class Tools
                         TempAns = TempAns & "%" & Hex(32)
                     End If
                 Case Else
-                    TempAns = TempAns & "%" & Hex$(Asc(Mid(StringToEncode, CurChr, 1)))
+                    TempAns = TempAns & "%" & Hex$(Asc(Mid(StringToEncode, CurChr, 1))).PadLeft(2, "0"c)
             End Select
 
             CurChr = CurChr + 1

@@ -45,6 +45,7 @@ Public Class StoreAndErrorTests
     Public Sub PublicHelpersEncodeAndSerialize()
         Assert.Equal("a%20b%21", Tools.URLEncode("a b!"))
         Assert.Equal("a+b", Tools.URLEncode("a b", True))
+        Assert.Equal("%09%0A", Tools.URLEncode(vbTab & vbLf))
         Dim xml As String = Tools.Serialize(New StringPair("Key1", "Value1"))
         Assert.Contains("<Key>Key1</Key>", xml)
         Assert.Contains("<Value>Value1</Value>", xml)

@@ -142,7 +142,8 @@ Public Module ImageList
                     ' It is always 32 bits per pixel with alpha, whatever the source format.
                     NewImage = New Bitmap(Original.Width, Original.Height)
                     Dim graphic As Drawing.Graphics = Drawing.Graphics.FromImage(NewImage)
-                    graphic.DrawImage(Original, 0, 0)
+                    ' Drawn at its size in pixels, so a source of another resolution is not scaled.
+                    graphic.DrawImage(Original, 0, 0, Original.Width, Original.Height)
                     ' Disposing the Graphics only releases the drawing surface, and the drawn
                     ' pixels stay in NewImage.
                     graphic.Dispose()
@@ -173,7 +174,9 @@ Public Module ImageList
         Try
             If Images.ContainsKey(Name) Then
                 ' The load, create and duplicate methods call this only after ContainsKey, so from
-                ' there the not-found branch is never taken.
+                ' there the not-found branch is never taken. Disposing releases the bitmap and
+                ' the file a loaded image keeps open.
+                Images.Item(Name).Dispose()
                 Images.Remove(Name)
                 Return Logic.True 'Success! Image is not longer available.
             Else
@@ -205,9 +208,14 @@ Public Module ImageList
                 If IO.Path.GetDirectoryName(Path) <> "" AndAlso IO.Directory.Exists(IO.Path.GetDirectoryName(Path)) = False Then
                     IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(Path))
                 End If
-                ' The format comes from the image, not from the extension, so bitmaps made by
-                ' CreateNew or DuplicateImage are written as PNG.
-                Images.Item(Name).Save(Path)
+                ' The format comes from the extension; any other extension keeps the image's own
+                ' format, which is PNG for bitmaps made by CreateNew or DuplicateImage.
+                Select Case IO.Path.GetExtension(CStr(Path)).ToLowerInvariant()
+                    Case ".bmp" : Images.Item(Name).Save(Path, ImageFormat.Bmp)
+                    Case ".jpg", ".jpeg" : Images.Item(Name).Save(Path, ImageFormat.Jpeg)
+                    Case ".png" : Images.Item(Name).Save(Path, ImageFormat.Png)
+                    Case Else : Images.Item(Name).Save(Path)
+                End Select
                 Return Logic.True 'Success! Image is saved!
             Else
                 Throw New UserCausedException(UserExceptionCause.ImageNotFound, "The Image '" + CStr(Name) + "' doesn't exist!", "Has the Image been loaded / created and is it's name spelled right?")

@@ -162,6 +162,7 @@ Public Module Imaging
                 ' width by 4 and the height by 2.
                 g.DrawImage(Images(Name), 0, 0, bmp.Width, bmp.Height)
                 g.Dispose()
+                Images(Name).Dispose()
                 Images(Name) = bmp
                 Return Logic.True
             Else
@@ -198,7 +199,9 @@ Public Module Imaging
                 End If
                 Dim g = Graphics.FromImage(Images(Name))
                 ' The pen made from this brush is one unit wide.
-                g.DrawLine(New Pen(New Drawing.SolidBrush(c)), sx, sy, ex, ey)
+                Using b As New Drawing.SolidBrush(c), p As New Pen(b)
+                    g.DrawLine(p, sx, sy, ex, ey)
+                End Using
                 g.Dispose()
                 Return Logic.True
             Else
@@ -236,7 +239,9 @@ Public Module Imaging
                 ' A one-unit outline runs from x to x + w and from y to y + h. It therefore covers
                 ' one pixel more in each direction than DrawSolidRectangle fills with the same
                 ' arguments. For example, x 10 and w 20 give outline columns 10 to 30.
-                g.DrawRectangle(New Pen(New Drawing.SolidBrush(c)), x_, y_, w, h)
+                Using b As New Drawing.SolidBrush(c), p As New Pen(b)
+                    g.DrawRectangle(p, x_, y_, w, h)
+                End Using
                 g.Dispose()
                 Return Logic.True
             Else
@@ -273,7 +278,9 @@ Public Module Imaging
                 Dim g = Graphics.FromImage(Images(Name))
                 ' FillRectangle covers exactly w by h pixels. For example, x 10 and w 20 fill
                 ' columns 10 to 29.
-                g.FillRectangle(New Drawing.SolidBrush(c), x_, y_, w, h)
+                Using b As New Drawing.SolidBrush(c)
+                    g.FillRectangle(b, x_, y_, w, h)
+                End Using
                 g.Dispose()
                 Return Logic.True
             Else
@@ -310,7 +317,9 @@ Public Module Imaging
                 Dim g = Graphics.FromImage(Images(Name))
                 ' The ellipse fits inside the rectangle x, y, w, h, and a circle needs w equal to
                 ' h.
-                g.DrawEllipse(New Pen(New Drawing.SolidBrush(c)), x_, y_, w, h)
+                Using b As New Drawing.SolidBrush(c), p As New Pen(b)
+                    g.DrawEllipse(p, x_, y_, w, h)
+                End Using
                 g.Dispose()
                 Return Logic.True
             Else
@@ -346,7 +355,9 @@ Public Module Imaging
                 End If
                 Dim g = Graphics.FromImage(Images(Name))
                 ' Same rectangle rules as DrawEllipse, but the inside is filled.
-                g.FillEllipse(New Drawing.SolidBrush(c), x_, y_, w, h)
+                Using b As New Drawing.SolidBrush(c)
+                    g.FillEllipse(b, x_, y_, w, h)
+                End Using
                 g.Dispose()
                 Return Logic.True
             Else
@@ -401,10 +412,13 @@ Public Module Imaging
                 ' colored subpixel fringes of ClearType.
                 g.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
                 ' X and Y give the top-left corner of the text's layout box, not its baseline.
-                g.DrawString(CStr(Text), f, New Drawing.SolidBrush(c), CInt(X), CInt(Y))
+                Using b As New Drawing.SolidBrush(c)
+                    g.DrawString(CStr(Text), f, b, CInt(X), CInt(Y))
+                End Using
                 g.Dispose()
-                ' The font's family lives in pfc, which must not be collected before the drawing ends.
-                GC.KeepAlive(pfc)
+                ' The font's family lives in pfc, so pfc is released only after the font.
+                f.Dispose()
+                pfc.Dispose()
                 Return Logic.True
             Else
                 Throw New UserCausedException(UserExceptionCause.ImageNotFound, "The Image '" & CStr(Name) & "' doesn't exist!", "Has the Image been loaded / created and is it's name spelled right?")
@@ -427,10 +441,9 @@ Public Module Imaging
                     Dim x_ As Integer = CInt(X)
                     Dim y_ As Integer = CInt(Y)
                     Dim g = Graphics.FromImage(Images(Name))
-                    ' This overload draws the source at its physical size, so a source whose DPI
-                    ' differs from the target's is scaled. Any part past the target's edges is
-                    ' clipped without an error.
-                    g.DrawImage(Images(SourceName), x_, y_)
+                    ' The source is drawn at its size in pixels, whatever its DPI. Any part past
+                    ' the target's edges is clipped without an error.
+                    g.DrawImage(Images(SourceName), x_, y_, Images(SourceName).Width, Images(SourceName).Height)
                     g.Dispose()
                     Return Logic.True
                 Else

@@ -37,7 +37,9 @@ Public Class ImageTests
         Assert.Equal(0, copy.GetPixel(0, 0).A)
         Assert.Equal(New Size(6, 5), Saved("new").Size)
 
+        Dim removed As Image = Globals.Images("copy")
         Assert.True(CBool(SquareBasic.ImageList.RemoveImage("copy")))
+        Assert.Throws(Of ArgumentException)(Function() removed.Width)
         AssertFails("ImageNotFound", Function() Imaging.GetWidth("copy"))
     End Sub
 

@@ -2,7 +2,7 @@ Public Module FontResolver
     ''' <summary>
     ''' Runs once on first use. The Fonts initializer below runs before this body, so the
     ''' dictionary already exists. "Arial (TrueType)" is stored as "Arial", mapped to the file
-    ''' under %WINDIR%\Fonts.
+    ''' under %WINDIR%\Fonts, or to the full path an entry may hold instead of a file name.
     ''' </summary>
     Sub New()
         Dim Reg As Microsoft.Win32.RegistryKey
@@ -12,8 +12,9 @@ Public Module FontResolver
         For Each s In Reg.GetValueNames
             Dim NiceName As String = s.Replace(" (TrueType)", "")
             Dim tempStr As String = CType(Reg.GetValue(s), String)
-            Fonts.Add(NiceName, My.Application.GetEnvironmentVariable("WINDIR") & "\Fonts\" & tempStr)
+            Fonts.Add(NiceName, If(IO.Path.IsPathRooted(tempStr), tempStr, My.Application.GetEnvironmentVariable("WINDIR") & "\Fonts\" & tempStr))
         Next
+        Reg.Close()
     End Sub
     Private Fonts As New Dictionary(Of String, String)
     Private UserFonts As New Dictionary(Of String, String)

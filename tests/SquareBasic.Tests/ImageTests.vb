@@ -146,6 +146,17 @@ Public Class ImageTests
         Assert.Equal(Environment.GetEnvironmentVariable("WINDIR") & "\Fonts\DejaVuSans.ttf", path)
         Assert.True(IO.File.Exists(path))
         Assert.False(CBool(Fonts.SystemFontExists("No Such Font")))
+
+        ' An entry may hold a full path in place of a file name; the list is read again to take it.
+        Dim entries As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows NT\CurrentVersion\Fonts", True)
+        entries.SetValue("Full Path Font (TrueType)", UserFontFile)
+        Try
+            GetType(FontResolver).TypeInitializer.Invoke(Nothing, Nothing)
+            Assert.Equal(UserFontFile, CStr(Fonts.GetSystemFontPath("Full Path Font")))
+        Finally
+            entries.DeleteValue("Full Path Font (TrueType)")
+            GetType(FontResolver).TypeInitializer.Invoke(Nothing, Nothing)
+        End Try
     End Sub
 
     <Fact>

@@ -148,10 +148,12 @@ Public Module GraphicObjects
                         Dim Stream As New MemoryStream
                         Images(ImageName).Save(Stream, ImageFormat.Png)
                         Stream.Position = 0
-                        ' An existing texture is updated in place rather than replaced; only an
-                        ' object without one gets a new Texture.
+                        ' A texture keeps its size, so an existing one is replaced by the new image's,
+                        ' and the rectangle shown is set to the new size; an object without one
+                        ' takes its rectangle from its first texture.
                         If Not IsNothing(CType(Drawables(Name), Sprite).Texture) Then
-                            CType(Drawables(Name), Sprite).Texture.Update(New Image(Stream))
+                            CType(Drawables(Name), Sprite).Texture = New Texture(Stream)
+                            CType(Drawables(Name), Sprite).TextureRect = New IntRect(0, 0, Images(ImageName).Width, Images(ImageName).Height)
                         Else
                             CType(Drawables(Name), Sprite).Texture = New Texture(Stream)
                         End If
@@ -160,7 +162,8 @@ Public Module GraphicObjects
                         Images(ImageName).Save(Stream, ImageFormat.Png)
                         Stream.Position = 0
                         If Not IsNothing(CType(Drawables(Name), Shape).Texture) Then
-                            CType(Drawables(Name), Shape).Texture.Update(New Image(Stream))
+                            CType(Drawables(Name), Shape).Texture = New Texture(Stream)
+                            CType(Drawables(Name), Shape).TextureRect = New IntRect(0, 0, Images(ImageName).Width, Images(ImageName).Height)
                         Else
                             CType(Drawables(Name), Shape).Texture = New Texture(Stream)
                         End If

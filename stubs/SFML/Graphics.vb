@@ -35,6 +35,18 @@ Namespace SFML.Graphics
         End Function
     End Structure
 
+    <StructLayout(LayoutKind.Sequential)>
+    Public Structure IntRect
+        Public Left As Integer
+        Public Top As Integer
+        Public Width As Integer
+        Public Height As Integer
+
+        Public Sub New(left As Integer, top As Integer, width As Integer, height As Integer)
+            Me.Left = left : Me.Top = top : Me.Width = width : Me.Height = height
+        End Sub
+    End Structure
+
     Friend Module Csfml
         Public Const Graphics As String = "libcsfml-graphics.so.2.5"
 
@@ -140,7 +152,14 @@ Namespace SFML.Graphics
             End Get
             Set(value As Texture)
                 _texture = value
-                Member(Of Native.SetTexture)("setTexture")(Handle, value.Handle, 1)
+                Member(Of Native.SetTexture)("setTexture")(Handle, value.Handle, 0)
+            End Set
+        End Property
+
+        ''' <summary>The part of the texture shown; setTexture sets it only for a first texture.</summary>
+        Public WriteOnly Property TextureRect As IntRect
+            Set(value As IntRect)
+                Member(Of Native.SetIntRect)("setTextureRect")(Handle, value)
             End Set
         End Property
     End Class
@@ -345,18 +364,10 @@ Namespace SFML.Graphics
         Private Shared Function sfTexture_createFromMemory(data As Byte(), size As UIntPtr, area As IntPtr) As IntPtr
         End Function
 
-        <DllImport(Csfml.Graphics)>
-        Private Shared Sub sfTexture_updateFromImage(texture As IntPtr, image As IntPtr, x As UInteger, y As UInteger)
-        End Sub
-
         Public Sub New(stream As Stream)
             Dim data As Byte() = ReadAll(stream)
             Handle = sfTexture_createFromMemory(data, New UIntPtr(CUInt(data.Length)), IntPtr.Zero)
             If Handle = IntPtr.Zero Then Throw New IOException("Failed to create texture from stream")
-        End Sub
-
-        Public Sub Update(image As Image)
-            sfTexture_updateFromImage(Handle, image.Handle, 0, 0)
         End Sub
     End Class
 End Namespace

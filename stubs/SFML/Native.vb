@@ -47,6 +47,7 @@ Namespace SFML
         <UnmanagedFunctionPointer(CallingConvention.Cdecl)> Public Delegate Function GetRect(obj As IntPtr) As Graphics.FloatRect
         <UnmanagedFunctionPointer(CallingConvention.Cdecl)> Public Delegate Sub SetPointer(obj As IntPtr, value As IntPtr)
         <UnmanagedFunctionPointer(CallingConvention.Cdecl)> Public Delegate Sub SetTexture(obj As IntPtr, texture As IntPtr, resetRect As Integer)
+        <UnmanagedFunctionPointer(CallingConvention.Cdecl)> Public Delegate Sub SetIntRect(obj As IntPtr, value As Graphics.IntRect)
         <UnmanagedFunctionPointer(CallingConvention.Cdecl)> Public Delegate Sub DrawOn(window As IntPtr, obj As IntPtr, states As IntPtr)
     End Module
 End Namespace

@@ -19,6 +19,7 @@ Public Class GraphicObjectTests
 
         SquareBasic.ImageList.CreateNew("other", 8, 8)
         Assert.True(CBool(GraphicObjects.SetImage("sprite", "other")))
+        Assert.Equal(8.0, CDbl(GraphicObjects.GetWidth("sprite")))
         Assert.True(CBool(GraphicObjects.SetImage("rect", "other")))
         AssertFails("ObjectTypeInvalid", Function() GraphicObjects.SetImage("text", "other"))
 

@@ -618,8 +618,12 @@ Public Module GameWindow
         End Get
         Set(value As Primitive)
             Try
-                __xpos = CInt(value)
-                Window.Position = New SFML.Window.Vector2i(__xpos, __ypos)
+                If Not IsNothing(Window) Then
+                    __xpos = CInt(value)
+                    Window.Position = New SFML.Window.Vector2i(__xpos, __ypos)
+                Else
+                    Throw New UserCausedException(UserExceptionCause.InitializationInvalid, "The window hasn't been initalized yet!", "Initalize the window using the GameWindow.Create function!")
+                End If
             Catch ex As Exception
                 Errors.ThrowError(ex, "GameWindow.PositionX")
             End Try
@@ -855,9 +859,10 @@ Public Module GameWindow
                            FullScreen As Primitive) As Primitive
         Try
             ' Any window that is still open is closed first, so at most one window is ever
-            ' open. Its field value is replaced below.
+            ' open. It is released, and its field value is replaced below.
             If Not IsNothing(Window) Then
                 If Window.IsOpen Then Window.Close()
+                Window.Dispose()
             End If
             ' CInt turns the Primitive into a number first. CUInt then raises an
             ' OverflowException for a negative size, which the Catch reports before any window
@@ -884,6 +889,7 @@ Public Module GameWindow
             __enteredtext = ""
             __joystickvalue = 0
             __joystickevent = ""
+            __joystickvaluehandled = True
             __registeredjoysticks = New List(Of Integer)
             __framerate = 0
             __framedelta = 0
@@ -989,9 +995,10 @@ Public Module GameWindow
                 ' The time is measured between two Display calls and is taken after
                 ' Window.Display. Any wait for vertical sync or for the frame-rate limit is
                 ' therefore included. Example: calls 0.016 s apart give DeltaTime 0.016 and
-                ' Framerate 62.5.
+                ' Framerate 62.5. Calls within one tick of the clock give DeltaTime 0 and keep
+                ' the last Framerate.
                 __framedelta = (Now - __lastframetime).TotalSeconds
-                __framerate = 1 / __framedelta
+                If __framedelta > 0 Then __framerate = 1 / __framedelta
                 __lastframetime = Now
                 Return Logic.True
             Else

@@ -5,7 +5,8 @@ Imports SFML.Window
 
 Namespace SFML.Graphics
     Public Class RenderWindow
-        Private ReadOnly Handle As IntPtr
+        Implements IDisposable
+        Private Handle As IntPtr
         ' Large enough for every member of CSFML's sfEvent union.
         Private ReadOnly EventBuffer As IntPtr = Marshal.AllocHGlobal(64)
 
@@ -28,6 +29,9 @@ Namespace SFML.Graphics
         <DllImport(Csfml.Graphics)>
         Private Shared Function sfRenderWindow_createUnicode(mode As VideoMode, title As Integer(), style As UInteger, settings As IntPtr) As IntPtr
         End Function
+        <DllImport(Csfml.Graphics)>
+        Private Shared Sub sfRenderWindow_destroy(window As IntPtr)
+        End Sub
         <DllImport(Csfml.Graphics)>
         Private Shared Sub sfRenderWindow_close(window As IntPtr)
         End Sub
@@ -92,6 +96,11 @@ Namespace SFML.Graphics
 
         Public Sub Close()
             sfRenderWindow_close(Handle)
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            If Handle <> IntPtr.Zero Then sfRenderWindow_destroy(Handle) : Marshal.FreeHGlobal(EventBuffer)
+            Handle = IntPtr.Zero
         End Sub
 
         Public Property Position As Vector2i

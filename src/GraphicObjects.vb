@@ -148,25 +148,16 @@ Public Module GraphicObjects
                         Dim Stream As New MemoryStream
                         Images(ImageName).Save(Stream, ImageFormat.Png)
                         Stream.Position = 0
-                        ' A texture keeps its size, so an existing one is replaced by the new image's,
-                        ' and the rectangle shown is set to the new size; an object without one
-                        ' takes its rectangle from its first texture.
-                        If Not IsNothing(CType(Drawables(Name), Sprite).Texture) Then
-                            CType(Drawables(Name), Sprite).Texture = New Texture(Stream)
-                            CType(Drawables(Name), Sprite).TextureRect = New IntRect(0, 0, Images(ImageName).Width, Images(ImageName).Height)
-                        Else
-                            CType(Drawables(Name), Sprite).Texture = New Texture(Stream)
-                        End If
+                        ' A texture keeps its size, so the object gets a new one from the image, and
+                        ' the rectangle shown is set to the image's size.
+                        CType(Drawables(Name), Sprite).Texture = New Texture(Stream)
+                        CType(Drawables(Name), Sprite).TextureRect = New IntRect(0, 0, Images(ImageName).Width, Images(ImageName).Height)
                     ElseIf TypeOf Drawables(Name) Is Shape Then
                         Dim Stream As New MemoryStream
                         Images(ImageName).Save(Stream, ImageFormat.Png)
                         Stream.Position = 0
-                        If Not IsNothing(CType(Drawables(Name), Shape).Texture) Then
-                            CType(Drawables(Name), Shape).Texture = New Texture(Stream)
-                            CType(Drawables(Name), Shape).TextureRect = New IntRect(0, 0, Images(ImageName).Width, Images(ImageName).Height)
-                        Else
-                            CType(Drawables(Name), Shape).Texture = New Texture(Stream)
-                        End If
+                        CType(Drawables(Name), Shape).Texture = New Texture(Stream)
+                        CType(Drawables(Name), Shape).TextureRect = New IntRect(0, 0, Images(ImageName).Width, Images(ImageName).Height)
                     Else
                         Throw New UserCausedException(UserExceptionCause.ObjectTypeInvalid, "The Object '" & Name & "' isn't a Sprite, a Circle or a Rectangle!", "None")
                     End If

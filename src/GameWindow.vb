@@ -287,7 +287,7 @@ Public Module GameWindow
             Try
                 If Not IsNothing(Window) Then
                     Dim nval As Integer = CInt(value)
-                    If nval <= 0 Or nval = 0 Then
+                    If nval <= 0 Then
                         __maxfps = 0
                         Window.SetFramerateLimit(0)
                     Else
@@ -469,7 +469,7 @@ Public Module GameWindow
         Get
             Try
                 If Not IsNothing(Window) Then
-                    Return CBool(__visible)
+                    Return __visible
                 Else
                     Throw New UserCausedException(UserExceptionCause.InitializationInvalid, "The window hasn't been initalized yet!", "Initalize the window using the GameWindow.Create function!")
                 End If
@@ -524,7 +524,7 @@ Public Module GameWindow
         Get
             Try
                 If Not IsNothing(Window) Then
-                    Return CBool(__cursorvisible)
+                    Return __cursorvisible
                 Else
                     Throw New UserCausedException(UserExceptionCause.InitializationInvalid, "The window hasn't been initalized yet!", "Initalize the window using the GameWindow.Create function!")
                 End If
@@ -553,7 +553,7 @@ Public Module GameWindow
         Get
             Try
                 If Not IsNothing(Window) Then
-                    Return CBool(__usevsync)
+                    Return __usevsync
                 Else
                     Throw New UserCausedException(UserExceptionCause.InitializationInvalid, "The window hasn't been initalized yet!", "Initalize the window using the GameWindow.Create function!")
                 End If
@@ -584,10 +584,10 @@ Public Module GameWindow
             Try
                 If Not IsNothing(Window) Then
                     If Globals.Images.ContainsKey(value) Then
-                        Dim betterstreamthanbase64becausethereshourglassthing As New IO.MemoryStream
-                        Globals.Images.Item(value).Save(betterstreamthanbase64becausethereshourglassthing, Drawing.Imaging.ImageFormat.Png)
-                        Dim sfmlimagehappinessmoment As New SFML.Graphics.Image(betterstreamthanbase64becausethereshourglassthing)
-                        Window.SetIcon(sfmlimagehappinessmoment.Size.X, sfmlimagehappinessmoment.Size.Y, sfmlimagehappinessmoment.Pixels)
+                        Dim PngStream As New IO.MemoryStream
+                        Globals.Images.Item(value).Save(PngStream, Drawing.Imaging.ImageFormat.Png)
+                        Dim IconImage As New SFML.Graphics.Image(PngStream)
+                        Window.SetIcon(IconImage.Size.X, IconImage.Size.Y, IconImage.Pixels)
                     Else
                         Throw New UserCausedException(UserExceptionCause.ImageNotFound, "The Image '" + CStr(value) + "' doesn't exist!", "Has the Image been loaded / created and is it's name spelled right?")
                     End If
@@ -608,7 +608,7 @@ Public Module GameWindow
         Get
             Try
                 If Not IsNothing(Window) Then
-                    Return CInt(__xpos)
+                    Return __xpos
                 Else
                     Throw New UserCausedException(UserExceptionCause.InitializationInvalid, "The window hasn't been initalized yet!", "Initalize the window using the GameWindow.Create function!")
                 End If
@@ -634,7 +634,7 @@ Public Module GameWindow
         Get
             Try
                 If Not IsNothing(Window) Then
-                    Return CInt(__ypos)
+                    Return __ypos
                 Else
                     Throw New UserCausedException(UserExceptionCause.InitializationInvalid, "The window hasn't been initalized yet!", "Initalize the window using the GameWindow.Create function!")
                 End If
@@ -743,7 +743,7 @@ Public Module GameWindow
                     If Not __joystickid = -1 Then
                         Dim Value As Integer = __joystickid
                         __joystickid = -1
-                        Return CInt(Value)
+                        Return Value
                     Else
                         Return Logic.False
                     End If
@@ -769,7 +769,7 @@ Public Module GameWindow
                         Dim Value As Single = __joystickvalue
                         __joystickvalue = 0
                         __joystickvaluehandled = True
-                        Return CSng(Value)
+                        Return Value
                     Else
                         Return Logic.False
                     End If
@@ -818,7 +818,7 @@ Public Module GameWindow
                 If Not IsNothing(Window) Then
                     Dim Value As New Dictionary(Of Primitive, Primitive)
                     For Each Item As Integer In __registeredjoysticks
-                        Value.Add(Value.Count, CInt(Item))
+                        Value.Add(Value.Count, Item)
                     Next
                     Return New Primitive(Value)
                 Else
@@ -882,8 +882,8 @@ Public Module GameWindow
             ' The operating system chooses the first position, so it is read back from the
             ' window rather than assumed. ScreenWidth, ScreenHeight and the Position getters
             ' depend on it.
-            __xpos = CInt(Window.Position.X)
-            __ypos = CInt(Window.Position.Y)
+            __xpos = Window.Position.X
+            __ypos = Window.Position.Y
             ' Every state field is reset here, so key, mouse, joystick and setting values from
             ' an earlier window never carry over into a new one.
             __enteredtext = ""
@@ -1098,8 +1098,8 @@ Public Module GameWindow
         __joystickvaluehandled = False
         __joystickid = CInt(e.JoystickId)
         ' SFML reports axis positions from -100 to 100, and that value is passed on unchanged.
-        __joystickvalue = CSng(e.Position)
-        __joystickevent = CType(e.Axis, Joystick.Axis).ToString
+        __joystickvalue = e.Position
+        __joystickevent = e.Axis.ToString
         RaiseEvent JoystickMoved()
     End Sub
     Private Sub Window_MouseMoved(sender As Object, e As MouseMoveEventArgs) Handles Window.MouseMoved
@@ -1117,7 +1117,7 @@ Public Module GameWindow
     Private Sub Window_TextEntered(sender As Object, e As TextEventArgs) Handles Window.TextEntered
         ' Only the most recent character is kept. A second TextEntered before EnteredText is
         ' read replaces the first.
-        __enteredtext = CType(e.Unicode, String)
+        __enteredtext = e.Unicode
         RaiseEvent TextEntered()
     End Sub
 

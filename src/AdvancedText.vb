@@ -9,7 +9,7 @@ Public Module AdvancedText
     ''' </summary>
     Public Function Replace(ByVal Text As Primitive, ByVal Replacement As Primitive, ByVal Search As Primitive) As Primitive
         Try
-            Return CType(CType(Text, String).Replace(CType(Search, String), CType(Replacement, String)), Primitive)
+            Return CType(Text, String).Replace(CType(Search, String), CType(Replacement, String))
         Catch ex As Exception
             ThrowError(ex, "AdvancedText.Replace")
         End Try
@@ -23,7 +23,7 @@ Public Module AdvancedText
             Dim retMap As New Collections.Generic.Dictionary(Of Primitive, Primitive)
             For Each item As String In ItemList
                 ' Keys are 0-based and consecutive: "a,b" becomes 0=a;1=b.
-                retMap.Add(CType(retMap.Count, Primitive), CType(item, Primitive))
+                retMap.Add(retMap.Count, item)
             Next
             Return Primitive.ConvertFromMap(retMap)
         Catch ex As Exception
@@ -48,7 +48,7 @@ Public Module AdvancedText
                     ReturnString = CType(List.Item(i), String)
                 End If
             Next
-            Return CType(ReturnString, Primitive)
+            Return ReturnString
         Catch ex As Exception
             ThrowError(ex, "AdvancedText.Join")
             Return Logic.False
@@ -65,7 +65,7 @@ Public Module AdvancedText
             Catch _exp As Exception
                 Throw New UserCausedException(UserExceptionCause.ParameterInvalid, "The Regex '" & CType(Pattern, String) & "' is invalid!", "Have one more look at your Regex! I know Regex is a hard business!")
             End Try
-            Return CType(compiledRegex.Replace(CType(Text, String), CType(Replacement, String)), Primitive)
+            Return compiledRegex.Replace(CType(Text, String), CType(Replacement, String))
         Catch ex As Exception
             ThrowError(ex, "AdvancedText.RegexReplace")
             Return Logic.False
@@ -83,7 +83,7 @@ Public Module AdvancedText
             ' Regex.Replace takes the count before the start index, the reverse of this method's
             ' parameters. Count is the maximum number of replacements and -1 means all. Start is
             ' the character index where searching begins.
-            Return CType(compiledRegex.Replace(CType(Text, String), CType(Replacement, String), CType(Count, Integer), CType(Start, Integer)), Primitive)
+            Return compiledRegex.Replace(CType(Text, String), CType(Replacement, String), CType(Count, Integer), CType(Start, Integer))
         Catch ex As Exception
             ThrowError(ex, "AdvancedText.RegexReplaceRange")
             Return Logic.False
@@ -103,7 +103,7 @@ Public Module AdvancedText
             For Each m As Match In matches
                 If m.Success Then
                     ' Matches are stored under 0-based consecutive keys, in the order they occur.
-                    returnHash.Add(CType(returnHash.Count, Primitive), CType(m.Value, Primitive))
+                    returnHash.Add(returnHash.Count, m.Value)
                 End If
             Next
             Return Primitive.ConvertFromMap(returnHash)
@@ -128,7 +128,7 @@ Public Module AdvancedText
                 ' did not take part are skipped, which shifts later groups down.
                 For Each gr As Group In firstMatch.Groups
                     If gr.Success Then
-                        returnHash.Add(CType(returnHash.Count, Primitive), CType(gr.Value, Primitive))
+                        returnHash.Add(returnHash.Count, gr.Value)
                     End If
                 Next
                 Return Primitive.ConvertFromMap(returnHash)

@@ -11,8 +11,8 @@ Public Module FontResolver
         Dim s As String
         For Each s In Reg.GetValueNames
             Dim NiceName As String = s.Replace(" (TrueType)", "")
-            Dim tempStr As String = CType(Reg.GetValue(s), String)
-            Fonts.Add(NiceName, If(IO.Path.IsPathRooted(tempStr), tempStr, My.Application.GetEnvironmentVariable("WINDIR") & "\Fonts\" & tempStr))
+            Dim FontFile As String = CType(Reg.GetValue(s), String)
+            Fonts.Add(NiceName, If(IO.Path.IsPathRooted(FontFile), FontFile, My.Application.GetEnvironmentVariable("WINDIR") & "\Fonts\" & FontFile))
         Next
         Reg.Close()
     End Sub

@@ -27,7 +27,7 @@ Public Structure ErrorReport
         Source = ex.Source
         StackTrace = ex.StackTrace
 
-        Version = "0.6.1"
+        Version = SquareVersion
         ' Local time when the report is built.
         DateAndTime = Now
         ComputerName = My.Computer.Name

@@ -80,7 +80,7 @@ Public Module Errors
             __lasterrormessage = NewException.Message
             __lasterrorobject = ObjectName
             If __showerrormessages Then _
-                MsgBox("Ein Fehler ist aufgetreten!" & vbCr & vbCr & "Name: " & __lasterrorreason & vbCr & "Meldung: " & __lasterrormessage & vbCr & "Funktion oder Eigenschaft: " & __lasterrorobject & vbCr & "Mögliche Lösungsversuche: " & CType(ex, UserCausedException).Solution.ToString, MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "Fehler")
+                MsgBox("Ein Fehler ist aufgetreten!" & vbCr & vbCr & "Name: " & __lasterrorreason & vbCr & "Meldung: " & __lasterrormessage & vbCr & "Funktion oder Eigenschaft: " & __lasterrorobject & vbCr & "Mögliche Lösungsversuche: " & NewException.Solution, MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "Fehler")
             ' Raised after the fields are set, so a handler can read LastErrorReason,
             ' LastErrorMessage and LastErrorObject.
             RaiseEvent ErrorHappened()
@@ -90,9 +90,7 @@ Public Module Errors
                 ' Serializing the report or setting the clipboard can fail. The empty catch keeps
                 ' such a failure from escaping into the caller's own catch block.
                 Try
-                    Dim rprt As New ErrorReport(ex, ObjectName)
-                    Dim str As String = Serialize(rprt)
-                    My.Computer.Clipboard.SetText(str)
+                    My.Computer.Clipboard.SetText(Serialize(New ErrorReport(ex, ObjectName)))
                 Catch exc As Exception
 
                 End Try

@@ -413,7 +413,7 @@ Public Module Imaging
                 g.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
                 ' X and Y give the top-left corner of the text's layout box, not its baseline.
                 Using b As New Drawing.SolidBrush(c)
-                    g.DrawString(CStr(Text), f, b, CInt(X), CInt(Y))
+                    g.DrawString(CStr(Text), f, b, x_, y_)
                 End Using
                 g.Dispose()
                 ' The font's family lives in pfc, so pfc is released only after the font.
@@ -465,8 +465,8 @@ Public Module Imaging
     Public Function SetPixel(ByVal Name As Primitive, ByVal X As Primitive, ByVal Y As Primitive, ByVal Color As Primitive, ByVal Alpha As Primitive) As Primitive
         Try
             If Images.ContainsKey(Name) Then
-                Dim w As Integer = CInt(Images(Name).Width)
-                Dim h As Integer = CInt(Images(Name).Height)
+                Dim w As Integer = Images(Name).Width
+                Dim h As Integer = Images(Name).Height
                 Dim x_ As Integer = CInt(X)
                 Dim y_ As Integer = CInt(Y)
                 ' Bitmap.SetPixel throws for coordinates outside the image. Valid values run from
@@ -503,8 +503,8 @@ Public Module Imaging
     Public Function GetPixel(ByVal Name As Primitive, ByVal X As Primitive, ByVal Y As Primitive) As Primitive
         Try
             If Images.ContainsKey(Name) Then
-                Dim w As Integer = CInt(Images(Name).Width)
-                Dim h As Integer = CInt(Images(Name).Height)
+                Dim w As Integer = Images(Name).Width
+                Dim h As Integer = Images(Name).Height
                 Dim x_ As Integer = CInt(X)
                 Dim y_ As Integer = CInt(Y)
                 ' Same bounds as SetPixel: 0 to width - 1 and 0 to height - 1.

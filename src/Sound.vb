@@ -28,8 +28,8 @@ Imports SFML.Audio
             ' existing files cannot be removed. The message assumes the usual cause: another
             ' instance in the same folder holding them. The program ends instead of running on
             ' without sound.
-            MsgBox("The audio library cannot be extracted!" & Chr(13) &
-   "Maybe there's already an instance of this Program running inside this Folder?" & Chr(13) &
+            MsgBox("The audio library cannot be extracted!" & vbCr &
+   "Maybe there's already an instance of this Program running inside this Folder?" & vbCr &
    "This program will be terminated!", MsgBoxStyle.Critical) : Program.End()
         End Try
     End Sub
